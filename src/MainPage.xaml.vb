@@ -104,7 +104,7 @@ Public NotInheritable Class MainPage
 
             Dim w As String = Me.ActualWidth.ToString
             Dim h As String = Me.ActualHeight.ToString
-            MsgBoxAsync("Wdith: " + w.ToString + System.Environment.NewLine + "Height: " + h.ToString)
+            MsgBoxAsync("Width: " + w.ToString + System.Environment.NewLine + "Height: " + h.ToString)
         Catch ex As Exception
             MsgBoxAsync(ex.Message.ToString)
         End Try

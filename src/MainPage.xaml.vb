@@ -71,8 +71,8 @@ Public NotInheritable Class MainPage
             Else
                 Debug.WriteLine("[RESCUE] Attempting revival now. Standby for explosions and shit")
                 ' Retries load the setup page, not the URI that failed.
-                Dim knarly as new Uri("http://www.videohost.example/svideo/autosetup-lumia.php")
-                WebViewControl.Navigate(knarly)
+                Dim AutoSetupUri As New Uri("http://www.videohost.example/svideo/autosetup-lumia.php")
+                WebViewControl.Navigate(AutoSetupUri)
             End If
         Else
             ' A success ends the failure run, so the limit counts consecutive failures.

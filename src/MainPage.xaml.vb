@@ -101,12 +101,9 @@ Public NotInheritable Class MainPage
 
     Private Sub sysinfoButton_Click(sender As Object, e As RoutedEventArgs)
         Try
-
-            Dim w As String = Me.ActualWidth.ToString
-            Dim h As String = Me.ActualHeight.ToString
-            MsgBoxAsync("Width: " + w.ToString + System.Environment.NewLine + "Height: " + h.ToString)
+            MsgBoxAsync("Width: " + Me.ActualWidth.ToString + System.Environment.NewLine + "Height: " + Me.ActualHeight.ToString)
         Catch ex As Exception
-            MsgBoxAsync(ex.Message.ToString)
+            MsgBoxAsync(ex.Message)
         End Try
     End Sub
 
